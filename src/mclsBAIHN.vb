@@ -126,7 +126,9 @@ Public Class mclsBAIHN
                 End If
             End With
         End If
-        Call mdrdMate.Close()
+        If Not mdrdMate Is Nothing Then
+            Call mdrdMate.Close()
+        End If
 
         Return blnRtn
     End Function
@@ -307,7 +309,7 @@ Public Class mclsBAIHN
         mobjcommDB.pfcGetHacyuSEQ_888() 'V KSEQζΎ
 
         'j^[pSEQ
-        mintMoniterSEQ = mobjcommDB.mintSirtzSEQ_888
+        mintMoniterSEQ = mobjcommDB.mintHacyuSEQ_888
 
         mstrSQL = ""
         ' There is no barcode condition, so every barcode under this company, store and code is
@@ -370,7 +372,9 @@ Public Class mclsBAIHN
             End With
         End If
 
-        mdrdMate.Close()
+        If Not mdrdMate Is Nothing Then
+            mdrdMate.Close()
+        End If
 
         Return 変更件数
 
@@ -722,7 +726,7 @@ Public Class mclsBAIHN
             blnReturn = False
         End Try
 
-        If mdrdMate.IsClosed = False Then mdrdMate.Close()
+        If Not mdrdMate Is Nothing AndAlso mdrdMate.IsClosed = False Then mdrdMate.Close()
 
         Return blnReturn
 
