@@ -106,7 +106,7 @@ Public Class mclsBAIHN
         Dim blnRtn As Boolean
 
         ' Returns False when at least one row already exists for this company, store, code and
-        ' barcode, and True when none does.
+        ' barcode or the query fails, and True when none does.
         blnRtn = True
 
         mstrSQL = ""
@@ -125,6 +125,8 @@ Public Class mclsBAIHN
                     End If
                 End If
             End With
+        Else
+            blnRtn = False
         End If
         If Not mdrdMate Is Nothing Then
             Call mdrdMate.Close()

@@ -183,7 +183,7 @@ Public Class mclsBAIHNTests
         Dim strLog As String = ReadLog()
 
         Assert.Equal(-1, objBAIHN.FncGetCount())
-        Assert.True(objBAIHN.FncJAN_Chk())
+        Assert.False(objBAIHN.FncJAN_Chk())
         Assert.False(objBAIHN.Fnc売変適用取得(New DataTable, 1, 2, C_DATE, 1, 2))
         Assert.False(objBAIHN.FncData_Get())
 
