@@ -423,8 +423,6 @@ Public Class mclsBAIHN
         '   @\ SQLΐέHi¨Dara ReaderlNXXjhλΑ·θ
         '
         '##############################################################################
-        Dim intRecordCount As Integer
-
         Try
             ' Binding mtrnOracle lets the statement join the transaction the caller opened.
             mcmdMate.Transaction = mtrnOracle
@@ -434,7 +432,7 @@ Public Class mclsBAIHN
                 .CommandText = mstrSQL
             End With
 
-            intRecordCount = mcmdMate.ExecuteNonQuery()
+            mcmdMate.ExecuteNonQuery()
 
             FncSQL_Write_Exec = True
 
@@ -457,8 +455,6 @@ Public Class mclsBAIHN
         '   @\ SQLΐέHi¨Dara ReaderlNXXjhλΑ·θ
         '
         '##############################################################################
-        Dim intRecordCount As Integer
-
         Try
             mcmdMate.Transaction = mtrnOracle
             With mcmdMate
@@ -467,7 +463,7 @@ Public Class mclsBAIHN
                 .CommandText = mstrSQL
             End With
 
-            intRecordCount = mcmdMate.ExecuteNonQuery()
+            mcmdMate.ExecuteNonQuery()
 
             FncSQL_Write_Exec_NO = True
 
