@@ -146,7 +146,6 @@ Public Class mclsBAIHN
         '	  Fήΐiέ^U^j
         '
         '#######################################################################
-        Dim intLine As Integer = 0
         mstrSQL = " INSERT INTO BAIHN ( "           ' @€@VKo^
         mstrSQL = mstrSQL & "  KAISYA  "                 'ρC
         mstrSQL = mstrSQL & " ,TENPO   "                'X
@@ -170,11 +169,11 @@ Public Class mclsBAIHN
         mstrSQL = mstrSQL & " ," & mlngJAN.ToString()            ' 
         ' Reads index 0, the single slot subClear creates. The index-1 based methods never touch
         ' it.
-        mstrSQL = mstrSQL & " ," & mudtM(intLine).intSTRDATE.ToString()             ' 
-        mstrSQL = mstrSQL & " ," & mudtM(intLine).decUKINS.ToString()           ' ό
-        mstrSQL = mstrSQL & " ," & mudtM(intLine).decDKINS.ToString()           ' ό
-        mstrSQL = mstrSQL & " ," & mudtM(intLine).decUKIN.ToString()           ' όΰ‘
-        mstrSQL = mstrSQL & " ," & mudtM(intLine).decDKIN.ToString()            ' όΰ‘
+        mstrSQL = mstrSQL & " ," & mudtM(0).intSTRDATE.ToString()             ' 
+        mstrSQL = mstrSQL & " ," & mudtM(0).decUKINS.ToString()           ' ό
+        mstrSQL = mstrSQL & " ," & mudtM(0).decDKINS.ToString()           ' ό
+        mstrSQL = mstrSQL & " ," & mudtM(0).decUKIN.ToString()           ' όΰ‘
+        mstrSQL = mstrSQL & " ," & mudtM(0).decDKIN.ToString()            ' όΰ‘
         ' Takes the date from the local clock through Now, while subMakeSQL_Insert_M uses
         ' mintSysDate from the database helper.
         mstrSQL = mstrSQL & " , " & Format(Now, "yyyyMMdd")    'Έϋϊt
