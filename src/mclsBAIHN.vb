@@ -717,7 +717,7 @@ Public Class mclsBAIHN
             dtbData.Clear()
             dtbData.Load(mdrdMate, LoadOption.OverwriteChanges)
 
-        Catch exexc As Exception
+        Catch objExcept As Exception
             ' Logs under mstrPGMID, where the other methods log under C_PGMID.
             Call Me.mobjcommDB.psbログ出力ERR(Me.mstrPGMID, strSQL, Nothing)
             blnReturn = False
